@@ -8,11 +8,11 @@ Imports UsersOnline.DAL
 ''' </summary>
 Public Class DataTests
 
-    Private Shared Function NewName() As String
+    Friend Shared Function NewName() As String
         Return "u" & Guid.NewGuid().ToString("N").Substring(0, 12)
     End Function
 
-    Private Shared Function Insert(ByVal name As String) As Integer
+    Friend Shared Function Insert(ByVal name As String) As Integer
         Using adapter As New UsersAdapter()
             Return adapter.Insert(name, "secret", name & "@example.com")
         End Using

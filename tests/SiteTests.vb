@@ -1,7 +1,5 @@
 Imports System.Text.RegularExpressions
 
-Imports UsersOnline.DAL
-
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
@@ -33,7 +31,7 @@ Public Class SiteTests
     <Fact>
     Public Sub RegisterChecksTheFormTheCaptchaAndTheName()
         Dim browser As New Browser()
-        Dim name = "r" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Dim name = DataTests.NewName()
         Dim fields = {"f_Username", name, "f_Password", "pw", "f_Password2", "pw", "f_EMail", name & "@example.com", "btnOK", "OK"}
 
         browser.Get("Register.aspx")
@@ -100,12 +98,8 @@ Public Class SiteTests
     ''' Stores a new member with the password "secret" and logs in with the password given.
     ''' </summary>
     Private Shared Function Login(ByVal browser As Browser, ByVal password As String, ByVal save As Boolean, ByRef name As String) As Integer
-        name = "m" & Guid.NewGuid().ToString("N").Substring(0, 12)
-        Dim ID_User As Integer
-
-        Using adapter As New UsersAdapter()
-            ID_User = adapter.Insert(name, "secret", name & "@example.com")
-        End Using
+        name = DataTests.NewName()
+        Dim ID_User = DataTests.Insert(name)
 
         browser.Get("Login.aspx")
         browser.Post("f_Username", name, "f_Password", password, "f_Save", If(save, "on", ""), "btnOK", "OK")

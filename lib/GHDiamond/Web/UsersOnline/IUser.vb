@@ -19,8 +19,8 @@ Namespace GHDiamond.Web.UsersOnline
         Private ReadOnly m_ID_User As Integer
         Private ReadOnly m_Username As String
 
-        Friend ReadOnly OnlinePassword As Int64
-        Friend ReadOnly UserFlags As UserFlags
+        Friend ReadOnly m_OnlinePassword As Int64
+        Friend ReadOnly m_UserFlags As UserFlags
 
         Friend m_IPAddress As String
         Friend m_RequestCount As Integer
@@ -30,8 +30,8 @@ Namespace GHDiamond.Web.UsersOnline
         Protected Sub New(ByVal ID_User As Integer, ByVal Username As String, ByVal OnlinePassword As Int64, ByVal UserFlags As UserFlags)
             m_ID_User = ID_User
             m_Username = Username
-            Me.OnlinePassword = OnlinePassword
-            Me.UserFlags = UserFlags
+            m_OnlinePassword = OnlinePassword
+            m_UserFlags = UserFlags
         End Sub
 
 

@@ -41,7 +41,7 @@ Namespace GHDiamond.Web.UsersOnline
             Dim ID_User As Integer = CheckLogin(Username, Password)
             If (ID_User <= 0) Then Return
 
-            SetUser(NewInstance(ID_User, Username, current.OnlinePassword, If(Save, UserFlags.Persistent, UserFlags.None)))
+            SetUser(NewInstance(ID_User, Username, current.m_OnlinePassword, If(Save, UserFlags.Persistent, UserFlags.None)))
         End Sub
 
         ''' <summary>
@@ -51,7 +51,7 @@ Namespace GHDiamond.Web.UsersOnline
             Dim current = IUser.Current()
             If (current Is Nothing) Then Return
 
-            SetUser(NewInstance(0, "Guest", current.OnlinePassword, UserFlags.None))
+            SetUser(NewInstance(0, "Guest", current.m_OnlinePassword, UserFlags.None))
         End Sub
 
 
@@ -101,10 +101,10 @@ Namespace GHDiamond.Web.UsersOnline
         End Sub
 
         Private Shared Sub SetCookie(ByVal context As HttpContext, ByVal user As IUser)
-            Dim cookie As New HttpCookie(COOKIE_NAME, user.OnlinePassword.ToString())
+            Dim cookie As New HttpCookie(COOKIE_NAME, user.m_OnlinePassword.ToString())
             cookie.HttpOnly = True
 
-            If ((user.UserFlags And UserFlags.Persistent) <> 0) Then
+            If ((user.m_UserFlags And UserFlags.Persistent) <> 0) Then
                 cookie.Expires = DateTime.Now.AddDays(30)
             End If
 

@@ -70,13 +70,13 @@ Namespace GHDiamond.Web.UsersOnline
             SyncLock m_Users
                 Dim old As IUser = Nothing
 
-                If (m_Users.TryGetValue(user.OnlinePassword, old)) Then
+                If (m_Users.TryGetValue(user.m_OnlinePassword, old)) Then
                     user.m_RequestCount = old.m_RequestCount
                     user.m_IPAddress = old.m_IPAddress
                     user.m_LastSeen = old.m_LastSeen
                 End If
 
-                m_Users(user.OnlinePassword) = user
+                m_Users(user.m_OnlinePassword) = user
             End SyncLock
         End Sub
 
