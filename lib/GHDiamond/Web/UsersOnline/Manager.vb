@@ -51,11 +51,16 @@ Namespace GHDiamond.Web.UsersOnline
             Dim current = IUser.Current()
             If (current Is Nothing) Then Return
 
-            SetUser(NewInstance(0, "Guest", current.m_OnlinePassword, UserFlags.None))
+            SetUser(NewGuest(current.m_OnlinePassword))
         End Sub
 
 
 #Region "Friend Methods"
+
+        ''' <summary>A guest: ID 0, named "Guest".</summary>
+        Friend Shared Function NewGuest(ByVal OnlinePassword As Int64) As IUser
+            Return NewInstance(0, "Guest", OnlinePassword, UserFlags.None)
+        End Function
 
         ''' <summary>
         ''' The entry of the request's browser, found once a request by its cookie; a browser

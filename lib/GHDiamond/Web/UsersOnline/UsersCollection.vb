@@ -50,7 +50,7 @@ Namespace GHDiamond.Web.UsersOnline
                 Dim user As IUser = Nothing
 
                 If (Not m_Users.TryGetValue(OnlinePassword, user)) Then
-                    user = Manager.NewInstance(0, "Guest", OnlinePassword, UserFlags.None)
+                    user = Manager.NewGuest(OnlinePassword)
                     m_Users.Add(OnlinePassword, user)
                 End If
 
