@@ -34,6 +34,13 @@ Public Class DataTests
             Using dr = adapter.Select(name)
                 Assert.Equal(ID_User, CInt(dr("ID_User")))
             End Using
+
+            ' A Cyrillic letter, outside the code page of VarChar parameters.
+            Dim unicodeName = NewName() & ChrW(&H416)
+            Dim ID_Unicode = Insert(unicodeName)
+            Using dr = adapter.Select(unicodeName)
+                Assert.Equal(ID_Unicode, CInt(dr("ID_User")))
+            End Using
         End Using
     End Sub
 

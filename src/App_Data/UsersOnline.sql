@@ -39,7 +39,7 @@ BEGIN
 END //
 
 -- The user with this ID or this name.
-CREATE PROCEDURE Users_SELECT(IN ID_User INT, IN Username VARCHAR(50))
+CREATE PROCEDURE Users_SELECT(IN ID_User INT, IN Username NVARCHAR(50))
 BEGIN
     SELECT u.ID_User, u.Username, u.EMail, u.Password FROM Users u WHERE u.ID_User = ID_User OR u.Username = Username;
 END //

@@ -115,7 +115,7 @@ Namespace DAL
 
                     With cmd.Parameters
                         .Add("@ID_User", SqlDbType.Int).Value = ID_User
-                        .Add("@Username", SqlDbType.VarChar).Value = Username.ToParameterValue()
+                        .Add("@Username", SqlDbType.NVarChar).Value = Username.ToParameterValue()
                     End With
 
                     ConnectionOpen()
