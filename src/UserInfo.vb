@@ -26,9 +26,9 @@ Public Class UserInfo
                 m_Roles = adapter.SelectRoleNames(ID_User)
             End Using
 
-            ' BinarySearch in IsInRole needs this sort order and uses the same default
-            ' comparer.
-            Array.Sort(m_Roles)
+            ' BinarySearch in IsInRole needs this sort order and uses the same comparer,
+            ' which ignores case.
+            Array.Sort(m_Roles, StringComparer.OrdinalIgnoreCase)
         End If
 
     End Sub
@@ -37,8 +37,8 @@ Public Class UserInfo
     Public Overrides Function IsInRole(ByVal role As String) As Boolean
         If (String.IsNullOrEmpty(role)) Then Return False
 
-        ' The argument is lowercased but stored names are not, so only roles stored in
-        ' lowercase can match.
+        ' The argument is lowercased for "user" and "guest"; stored names are compared
+        ' without regard to case.
         role = role.ToLower()
 
         ' "user" and "guest" are answered from the ID alone, without the stored roles.
@@ -48,7 +48,7 @@ Public Class UserInfo
 
         If (m_Roles Is Nothing) Then Return False
 
-        Return (Array.BinarySearch(m_Roles, role) >= 0)
+        Return (Array.BinarySearch(m_Roles, role, StringComparer.OrdinalIgnoreCase) >= 0)
     End Function
 
 

@@ -63,7 +63,7 @@ Public Class DataTests
 
         Using roles As New RolesAdapter()
             Assert.True(roles.Insert(ID_User, 1))
-            Assert.Equal(New String() {"admin"}, roles.SelectRoleNames(ID_User))
+            Assert.Equal(New String() {"Admin"}, roles.SelectRoleNames(ID_User))
 
             Dim member = CType(UserInfo.NewInstance(ID_User, name, 1, UserFlags.None), UserInfo)
             Assert.True(member.IsInRole("admin"))

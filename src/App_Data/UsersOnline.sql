@@ -21,7 +21,7 @@ CREATE TABLE Users_Roles (
     FOREIGN KEY (ID_Role) REFERENCES Roles (ID_Role)
 );
 
-INSERT INTO Roles (RoleName) VALUES ('admin');
+INSERT INTO Roles (RoleName) VALUES ('Admin');
 
 DELIMITER //
 
