@@ -49,6 +49,9 @@ Namespace DAL
                     End With
 
                     ConnectionOpen()
+                    ' Both procedures run in one transaction; until Commit, closing the
+                    ' connection rolls the user row back.
+                    cmd.Transaction = m_Connection.BeginTransaction()
 
                     ' User ID ist der Rückgabewert
                     '
@@ -74,6 +77,7 @@ Namespace DAL
                     End With
 
                     cmd.ExecuteNonQuery()
+                    cmd.Transaction.Commit()
 
                 End Using
 

@@ -1,7 +1,8 @@
 ' Stand-in for SQL Server: a small TDS server on 127.0.0.1 that hands every request on to a
 ' local MariaDB through MySqlConnector, logged in with the user, password and database of the
 ' TDS login. RPC calls become stored-procedure calls, sp_executesql and SQL batches run their
-' text with the @ parameters; result sets, row counts and errors go back as TDS tokens.
+' text with the @ parameters, transaction requests begin, commit or roll back; result sets, row
+' counts and errors go back as TDS tokens.
 ' Usage: SqlServer TDS_PORT MARIADB_PORT
 Imports System.Data
 Imports System.Globalization
@@ -67,6 +68,9 @@ Module Program
                                 w.Write(CByte(&H79)) ' RETURNSTATUS
                                 w.Write(0)
                                 Done(w, &HFE, 0, 0, 0)
+                            Case &HE ' transaction manager
+                                Transact(w, data, db)
+                                Done(w, &HFD, 0, 0, 0)
                             Case &H6 ' attention
                                 Done(w, &HFD, &H20, 0, 0)
                         End Select
@@ -194,6 +198,24 @@ Module Program
 
         Return cmd
     End Function
+
+    ''' <summary>
+    ''' Begins (5), commits (7) or rolls back (8) the MariaDB transaction and reports it as
+    ''' ENVCHANGE 8, 9 or 10 with an 8-byte descriptor.
+    ''' </summary>
+    Private Sub Transact(ByVal w As BinaryWriter, ByVal data As Byte(), ByVal db As MySqlConnection)
+        Dim request = BitConverter.ToUInt16(data, BitConverter.ToInt32(data, 0))
+
+        Using cmd As New MySqlCommand(If(request = 5, "START TRANSACTION", If(request = 7, "COMMIT", "ROLLBACK")), db)
+            cmd.ExecuteNonQuery()
+        End Using
+
+        w.Write(New Byte() {&HE3, 11, 0, CByte(If(request = 5, 8, request + 2))})
+        If (request <> 5) Then w.Write(CByte(0))
+        w.Write(CByte(8))
+        w.Write(1L)
+        If (request = 5) Then w.Write(CByte(0))
+    End Sub
 
     Private Function ReadValue(ByVal data As Byte(), ByRef pos As Integer) As Object
         Dim type = data(pos)
