@@ -21,7 +21,8 @@ Public Class DataTests
 
     <Fact>
     Public Sub InsertStoresTheUserAndSelectFindsItByIDAndByName()
-        Dim name = NewName()
+        ' A Cyrillic letter, outside the code page of VarChar parameters.
+        Dim name = NewName() & ChrW(&H416)
         Dim ID_User = Insert(name)
         Assert.True(ID_User > 0)
 
@@ -33,13 +34,6 @@ Public Class DataTests
 
             Using dr = adapter.Select(name)
                 Assert.Equal(ID_User, CInt(dr("ID_User")))
-            End Using
-
-            ' A Cyrillic letter, outside the code page of VarChar parameters.
-            Dim unicodeName = NewName() & ChrW(&H416)
-            Dim ID_Unicode = Insert(unicodeName)
-            Using dr = adapter.Select(unicodeName)
-                Assert.Equal(ID_Unicode, CInt(dr("ID_User")))
             End Using
         End Using
     End Sub
