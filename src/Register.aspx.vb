@@ -24,8 +24,8 @@ Public Class Register
         If String.IsNullOrEmpty(Username) Then Return
 
         Dim intNewID As Integer
-        Using dAdaptador As New UsersAdapter()
-            intNewID = dAdaptador.Insert(Username, f_Password.Text, f_EMail.Text)
+        Using adapter As New UsersAdapter()
+            intNewID = adapter.Insert(Username, f_Password.Text, f_EMail.Text)
         End Using
         ' Any ID of zero or less counts as a failed insert.
         If intNewID <= 0 Then

@@ -15,13 +15,13 @@ Namespace DAL
             ' entry is not cached, so each later call reads it again.
             If (m_ConnectionString Is Nothing) Then
 
-                Dim conn_String As String = WebConfigurationManager.ConnectionStrings("CSMain").ConnectionString
+                Dim connectionString As String = WebConfigurationManager.ConnectionStrings("CSMain").ConnectionString
 
-                If (String.IsNullOrEmpty(conn_String)) Then
+                If (String.IsNullOrEmpty(connectionString)) Then
                     Return Nothing
                 End If
 
-                m_ConnectionString = conn_String
+                m_ConnectionString = connectionString
             End If
 
             Return New SqlConnection(m_ConnectionString)
