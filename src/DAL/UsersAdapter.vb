@@ -113,8 +113,7 @@ Namespace DAL
                 ' name overload passes -1 as the ID.
                 If (ID_User <= 0 AndAlso String.IsNullOrEmpty(Username)) Then Return Nothing
 
-                Dim cmd As SqlCommand = New SqlCommand(SQL_SP_SELECT, m_Connection)
-                Try
+                Using cmd As New SqlCommand(SQL_SP_SELECT, m_Connection)
                     cmd.CommandType = CommandType.StoredProcedure
 
                     With cmd.Parameters
@@ -135,13 +134,7 @@ Namespace DAL
                     End If
 
                     dr.Dispose()
-
-                Finally
-                    If (cmd IsNot Nothing) Then
-                        cmd.Dispose()
-                    End If
-
-                End Try
+                End Using
 
             Catch ex As Exception
                 OnException(ex)
