@@ -22,7 +22,7 @@ Public Class UserInfo
             ' Guests have no roles
             '
         Else
-            Using adapter As New UsersOnline.DAL.RolesAdapter
+            Using adapter As New RolesAdapter
                 m_Roles = adapter.SelectRoleNames(ID_User)
             End Using
 
